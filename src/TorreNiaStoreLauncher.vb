@@ -144,7 +144,11 @@ Public Class TorreNiaStoreLauncher
     End Function
 
     Public Sub openLinkInBrowser(ByVal url As String)
-        System.Diagnostics.Process.Start(url)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            System.Diagnostics.Process.Start("xdg-open", url)
+        Else
+            System.Diagnostics.Process.Start(url)
+        End If
     End Sub
 
     Public Function IsAlphaNumeric(ByVal strToCheck As String) As Boolean
