@@ -121,8 +121,8 @@ Public Class TorreNiaStoreLauncher
             Using client As New WebClient()
                 Dim authObj = New NameValueCollection()
                 authObj.Add("do", "login")
-                authObj.Add("u", Convert.ToBase64String(System.Text.ASCIIEncoding.ASCII.GetBytes(u)))
-                authObj.Add("p", Convert.ToBase64String(System.Text.ASCIIEncoding.ASCII.GetBytes(p)))
+                authObj.Add("u", Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(u)))
+                authObj.Add("p", Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(p)))
                 authObj.Add("s", s)
 
                 client.Headers.Add("Developer", "TorreNia")

@@ -88,6 +88,10 @@ Public Class LauncherTests
         Assert.Single(opened)
         Assert.StartsWith("http://www.shop.example/store/login/LoginExternal.jsp?ltoken=LOGIN_", opened(0))
         Assert.Contains("POST /store/login/LoginExternal.jsp Developer=TorreNia u=demo s=" & New TorreNiaStoreLauncher().getSystemSerialKey(), run.StoreOutput)
+
+        fill(form, "maria", "contraseña1")
+        Assert.Null(run.Click(form.Controls("btnLogin")))
+        Assert.Equal(2, run.BrowserOpened(2).Length)
     End Sub
 
     <Theory>

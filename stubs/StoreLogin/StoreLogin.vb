@@ -48,7 +48,7 @@ Module StoreLogin
 
     Private Function decode(ByVal value As String) As String
         Try
-            Return Encoding.ASCII.GetString(Convert.FromBase64String(value))
+            Return Encoding.UTF8.GetString(Convert.FromBase64String(value))
         Catch ex As Exception
             Return ""
         End Try
