@@ -1,10 +1,10 @@
 Public Class Launcher
     Private serialkey As String = ""
-    Private wb As New TorreNiaStoreLauncher
+    Private storeLauncher As New TorreNiaStoreLauncher
 
     Private Sub Launcher_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        wb.initSettingsFile()
-        Dim settings As Hashtable = wb.getSettingsData()
+        storeLauncher.initSettingsFile()
+        Dim settings As Hashtable = storeLauncher.getSettingsData()
 
         'set username and password preference
 
@@ -21,7 +21,7 @@ Public Class Launcher
             chkAgree.Checked = True
         End If
 
-        serialkey = wb.getSystemSerialKey()
+        serialkey = storeLauncher.getSystemSerialKey()
     End Sub
 
     Private Sub btnLogin_Clicked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogin.Click
@@ -46,7 +46,7 @@ Public Class Launcher
             Return
         End If
 
-        If Not wb.IsAlphaNumeric(tmpUsername) Then
+        If Not storeLauncher.IsAlphaNumeric(tmpUsername) Then
             MessageBox.Show("Please enter an alphanumeric username only", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtUsername.Focus()
             txtUsername.SelectAll()
@@ -77,7 +77,7 @@ Public Class Launcher
         pbWait.Visible = True
 
         Try
-            Dim loginToken As String = wb.getLoginTokenFromStore(tmpUsername, tmpPassword, serialkey)
+            Dim loginToken As String = storeLauncher.getLoginTokenFromStore(tmpUsername, tmpPassword, serialkey)
 
             If String.IsNullOrEmpty(loginToken) Then
                 MessageBox.Show("Communication Error: Unable to get Login Token", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -93,7 +93,7 @@ Public Class Launcher
 
             Dim url As String = TorreNiaStoreLauncher.STORE_LOGIN_URL & "?ltoken=" & loginToken
 
-            wb.openLinkInBrowser(url)
+            storeLauncher.openLinkInBrowser(url)
             pbWait.Visible = False
 
 
@@ -113,13 +113,13 @@ Public Class Launcher
             tmpAgreed = "set"
         End If
 
-        wb.saveSettingsData(txtUsername.Text, txtPassword.Text, tmpAgreed)
+        storeLauncher.saveSettingsData(txtUsername.Text, txtPassword.Text, tmpAgreed)
     End Sub
     Private Sub lnklblSAA_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
 
     End Sub
     Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
-        wb.openLinkInBrowser(TorreNiaStoreLauncher.STORE_URL)
+        storeLauncher.openLinkInBrowser(TorreNiaStoreLauncher.STORE_URL)
     End Sub
 
     Private Sub chkAgree_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAgree.CheckedChanged
@@ -132,6 +132,6 @@ Public Class Launcher
     End Sub
 
     Private Sub lnkAgree_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblAgreeLink.LinkClicked
-        wb.openLinkInBrowser(TorreNiaStoreLauncher.STORE_TERMS_URL)
+        storeLauncher.openLinkInBrowser(TorreNiaStoreLauncher.STORE_TERMS_URL)
     End Sub
 End Class
