@@ -115,7 +115,7 @@ Public Class TorreNiaStoreLauncher
     End Sub
 
     Public Function getLoginTokenFromStore(ByVal u As String, ByVal p As String, ByVal s As String) As String
-        Dim settings As String = ""
+        Dim loginToken As String = ""
 
         Try
             Using client As New WebClient()
@@ -131,16 +131,16 @@ Public Class TorreNiaStoreLauncher
                 Dim responsebytes As Byte() = client.UploadValues(STORE_LOGIN_URL, "POST", authObj)
                 Dim responsebuffer As String = New System.Text.UTF8Encoding().GetString(responsebytes)
 
-                ' set settings only if some sort of user token recieved from store server
+                ' keep the answer only if some sort of user token was received from the store server
                 If Not String.IsNullOrEmpty(responsebuffer) Then
-                    settings = responsebuffer
+                    loginToken = responsebuffer
                 End If
             End Using
         Catch ex As Exception
-            settings = "Communication error: " + ex.Message
+            loginToken = "Communication error: " + ex.Message
         End Try
 
-        Return settings
+        Return loginToken
     End Function
 
     Public Sub openLinkInBrowser(ByVal url As String)
