@@ -54,7 +54,7 @@ Public Class TorreNiaStoreLauncher
         settings.Add("serial", getSystemSerialKey())
 
         Dim folder As String = getSettingsFileFolder()
-        Dim settingsFile As String = folder + "/" + "settings.xml"
+        Dim settingsFile As String = folder + "/" + SETTINGS_FILE
 
         If File.Exists(settingsFile) Then
             Dim xpd As XPathDocument
