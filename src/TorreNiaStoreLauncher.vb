@@ -14,19 +14,15 @@ Public Class TorreNiaStoreLauncher
     Public Shared ReadOnly SETTINGS_FILE As String = "settings.xml"
 
     Public Function getSystemSerialKey() As String
-        Dim serial As String = ""
         Dim sb As StringBuilder = New StringBuilder
-        sb.Append(Environment.UserName.ToString())
+        sb.Append(Environment.UserName)
         sb.Append(Environment.OSVersion.ToString())
-        sb.Append(Environment.MachineName.ToString())
-        serial = getSHA1Hash(sb.ToString())
-        Return serial
+        sb.Append(Environment.MachineName)
+        Return getSHA1Hash(sb.ToString())
     End Function
 
     Private Function getSettingsFileFolder() As String
-        Dim folder As String = Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) + "/" + "StoreLauncher"
-
-        Return folder
+        Return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "/" + "StoreLauncher"
     End Function
 
     Public Sub initSettingsFile()
@@ -75,7 +71,7 @@ Public Class TorreNiaStoreLauncher
                 nusername = iter.Current.Value
                 If Not String.IsNullOrEmpty(nusername) Then
                     settings.Remove("username")
-                    settings.Add("username", nusername.ToString())
+                    settings.Add("username", nusername)
                 End If
             End If
 
@@ -84,7 +80,7 @@ Public Class TorreNiaStoreLauncher
                 npassword = iter.Current.Value
                 If Not String.IsNullOrEmpty(npassword) Then
                     settings.Remove("password")
-                    settings.Add("password", npassword.ToString())
+                    settings.Add("password", npassword)
                 End If
             End If
 
@@ -93,7 +89,7 @@ Public Class TorreNiaStoreLauncher
                 nagreed = iter.Current.Value
                 If Not String.IsNullOrEmpty(nagreed) Then
                     settings.Remove("agreed")
-                    settings.Add("agreed", nagreed.ToString())
+                    settings.Add("agreed", nagreed)
                 End If
             End If
 
